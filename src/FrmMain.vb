@@ -26,7 +26,7 @@ Public Class FrmMain
     Public Sub ToLs(ByVal sender As Object, ByVal e As EventArgs)
         ' The connector passes its message as the sender. Invoke moves it onto the UI thread and
         ' blocks the caller until it has been logged.
-        Me.Invoke(New EventHandler(AddressOf AddT), New Object() {sender})
+        Me.Invoke(New EventHandler(AddressOf AddT), New Object() {sender, e})
     End Sub
     Protected Impl As [cInt].IIImplementation
 
@@ -310,10 +310,11 @@ Public Class FrmMain
                 Else
                     WriteToLog("Problema con la conexion encontrado...")
                     WriteToLog("Intentando reconectar, espere un momento...")
-                    ' btnStop_Click stamps LastDisconnected with today's date, so after this
-                    ' reconnect TProcess_Tick will not auto-disconnect again today, even past the
-                    ' end hour.
+                    ' btnStop_Click stamps LastDisconnected with today's date; the reconnect is not
+                    ' the day's disconnect, so the stamp is put back for TProcess_Tick.
+                    Dim KeepDisconnected As DateTime = LastDisconnected
                     btnStop_Click(Nothing, Nothing)
+                    LastDisconnected = KeepDisconnected
                     btnStart_Click(Nothing, Nothing)
                 End If
             Else
