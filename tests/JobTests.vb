@@ -129,7 +129,7 @@ Public Class JobTests
         Tick(Form.TProcess)
         Assert.Contains("Ejecutando por Timer (5 minutos) ", InterfaceLog)
         Assert.Equal({"INV-1.txt"}, Names(Erp))
-        Assert.True(Form.btnStart.Enabled = False)
+        Assert.False(Form.btnStart.Enabled)
     End Sub
 
     ' Outside the window, and after a connect earlier today, the timer does not connect.
