@@ -62,7 +62,8 @@ Public Class ErpConnector
     ' Tokens are matched in SyncParam as substrings, as FrmMain.SyncAll matches them.
     Public Function SomethingToDo(ByVal SyncParam As String) As Boolean Implements [cInt].IIImplementation.SomethingToDo
         For Each Document In PendingDocuments()
-            If TokenOf(Document) <> "" AndAlso SyncParam.Contains(TokenOf(Document)) Then Return True
+            Dim Token As String = TokenOf(Document)
+            If Token <> "" AndAlso SyncParam.Contains(Token) Then Return True
         Next
         Return False
     End Function
