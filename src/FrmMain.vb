@@ -119,7 +119,7 @@ Public Class FrmMain
         Try
 
             ' ConnectErp reports success with a result starting "[0]". A result shorter than three
-            ' characters throws here and is handled by the Catch, which re-enables Start.
+            ' characters throws here and is handled by the Catch, which logs it and re-enables Start.
             If Impl.ConnectErp.Substring(0, 3) = "[0]" Then
                 Watchfolder.EnableRaisingEvents = True
                 SapConnected = True
@@ -131,6 +131,7 @@ Public Class FrmMain
 
         Catch ex As Exception
             btnStart.Enabled = True
+            WriteToLog(ex.Message)
         Finally
             Cursor.Current = Cursors.Default
         End Try
@@ -186,10 +187,15 @@ Public Class FrmMain
             ' rerun below.
             PendingFilesToProcess = 0
             WriteToWatchLog("running Interface")
-            SyncAll()
-            WriteToWatchLog("Interface Finished")
-            Occupied = 0
-            TProcess.Enabled = True
+            ' A connector call that throws ends the pass, but the flag and the timer are still
+            ' released so later syncs run.
+            Try
+                SyncAll()
+                WriteToWatchLog("Interface Finished")
+            Finally
+                Occupied = 0
+                TProcess.Enabled = True
+            End Try
             Application.DoEvents()
             If PendingFilesToProcess > 0 Then
                 RunInterface()

@@ -91,6 +91,20 @@ Public Class JobTests
         Assert.Equal("All Sync Done", Log.Last())
     End Sub
 
+    ' A connector call that throws ends that run, and later runs still sync.
+    <Fact>
+    Public Sub SyncRunThatThrowsDoesNotStopLaterRuns()
+        Doc("INV-1.txt")
+        Form.btnStart.PerformClick()
+        OnConnectorMessage(Sub(Message) If Message.StartsWith("Invoice") Then Throw New TimeoutException("ERP no responde"))
+        Assert.Throws(Of TimeoutException)(Sub() Form.RunInterface())
+        Assert.True(Form.TProcess.Enabled)
+
+        Doc("CLI-2.txt")
+        Form.RunInterface()
+        Assert.Equal({"CLI-2.txt", "INV-1.txt"}, Names(Erp))
+    End Sub
+
     <Fact>
     Public Sub SyncRunWithNothingPendingForSyncParamDoesNothing()
         SetSetting("SyncParam", "INV")
