@@ -352,10 +352,10 @@ Public Class FrmMain
 
     Private Function CheckProcess(ByVal titletext As String) As Boolean
         Dim rCheckProcess As Boolean = False
-        Dim Proceses As Process()
+        Dim Processes As Process()
         Dim P As Process
-        Proceses = Process.GetProcesses()
-        For Each P In Proceses
+        Processes = Process.GetProcesses()
+        For Each P In Processes
             If P.MainWindowTitle = titletext Then
                 rCheckProcess = True
                 ShowWindow(P.MainWindowHandle, 9)  ' SW_RESTORE
@@ -418,8 +418,8 @@ Public Class FrmMain
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
 
         Dim prueba As String = "CAN/FE8-166/B-49428675 BANRURAL/26-04-2019-03-05-2019/EFECTIVO"
-        Dim gg As String = prueba.Substring(0, prueba.LastIndexOf("/"))
-        gg = gg.Substring(0, gg.LastIndexOf("/"))
+        Dim trimmed As String = prueba.Substring(0, prueba.LastIndexOf("/"))
+        trimmed = trimmed.Substring(0, trimmed.LastIndexOf("/"))
 
 
     End Sub
